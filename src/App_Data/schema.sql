@@ -1,0 +1,6 @@
+CREATE TABLE UserAccounts (UserID INT NOT NULL PRIMARY KEY);
+CREATE TABLE PasswordLists (PasswordListID INT NOT NULL PRIMARY KEY, PasswordList NVARCHAR(255) NOT NULL);
+CREATE TABLE SecurityGroups (SecurityGroupID INT NOT NULL PRIMARY KEY);
+CREATE TABLE SecurityGroupsMembership (SecurityGroupID INT NOT NULL, UserID INT NOT NULL);
+CREATE TABLE PasswordListsACL (PasswordListID INT NOT NULL, UserID INT NULL, SecurityGroupID INT NULL);
+CREATE TABLE DebugInfo (DebugDate DATETIME NOT NULL, DebugTitle NVARCHAR(255), DebugDetails NVARCHAR(4000), DebugType NVARCHAR(50));

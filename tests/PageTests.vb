@@ -49,17 +49,17 @@ Public Class Site
 
     ''' <summary>Returns the status, the Location header and the body; redirects are not followed.</summary>
     Public Shared Function Request(ByVal Url As String, ByVal Cookies As CookieContainer, Optional ByVal Form As String = Nothing) As Tuple(Of Integer, String, String)
-        Dim Call_ As HttpWebRequest = CType(WebRequest.Create(Url), HttpWebRequest)
-        Call_.AllowAutoRedirect = False
-        Call_.CookieContainer = Cookies
+        Dim Asked As HttpWebRequest = CType(WebRequest.Create(Url), HttpWebRequest)
+        Asked.AllowAutoRedirect = False
+        Asked.CookieContainer = Cookies
         If Form IsNot Nothing Then
-            Call_.Method = "POST"
-            Call_.ContentType = "application/x-www-form-urlencoded"
-            Using Writer As New StreamWriter(Call_.GetRequestStream())
+            Asked.Method = "POST"
+            Asked.ContentType = "application/x-www-form-urlencoded"
+            Using Writer As New StreamWriter(Asked.GetRequestStream())
                 Writer.Write(Form)
             End Using
         End If
-        Using Answer As HttpWebResponse = CType(Call_.GetResponse(), HttpWebResponse)
+        Using Answer As HttpWebResponse = CType(Asked.GetResponse(), HttpWebResponse)
             Using Reader As New StreamReader(Answer.GetResponseStream())
                 Return Tuple.Create(CInt(Answer.StatusCode), Answer.Headers("Location"), Reader.ReadToEnd())
             End Using

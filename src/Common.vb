@@ -26,8 +26,8 @@ Namespace Passwordstate
         ''' </summary>
         Public Shared Sub AddDebugInfoData(ByVal DebugTitle As String, ByVal DebugDetails As String, ByVal DebugType As String)
 
-            Dim myConnection As OleDbConnection
-            Dim myCommand As OleDbCommand
+            Dim myConnection As OleDbConnection = Nothing
+            Dim myCommand As OleDbCommand = Nothing
 
             Try
                 myConnection = New OleDbConnection("Provider=SQLNCLI11;" & ConfigurationManager.ConnectionStrings("PasswordstateConnectionString").ConnectionString)
@@ -44,6 +44,8 @@ Namespace Passwordstate
                 myCommand.Dispose()
                 myConnection.Dispose()
             Catch ex As Exception
+                If myCommand IsNot Nothing Then myCommand.Dispose()
+                If myConnection IsNot Nothing Then myConnection.Dispose()
             End Try
 
         End Sub

@@ -57,9 +57,9 @@ Partial Class passwords_shared_default_getscreenwidth
         Dim PasswordListName As String = ""
         Dim thisSqlStatement As String = ""
         Dim returnVal As String = ""
-        Dim myConnection As OleDbConnection
-        Dim myCommand As OleDbCommand
-        Dim myReader As OleDbDataReader
+        Dim myConnection As OleDbConnection = Nothing
+        Dim myCommand As OleDbCommand = Nothing
+        Dim myReader As OleDbDataReader = Nothing
         Dim ErrorLogID As Object = Nothing
 
         Try
@@ -118,6 +118,11 @@ Partial Class passwords_shared_default_getscreenwidth
             End If
 
         Catch ex As Exception
+            ' Release whatever was opened before the failure.
+            If myReader IsNot Nothing Then myReader.Dispose()
+            If myCommand IsNot Nothing Then myCommand.Dispose()
+            If myConnection IsNot Nothing Then myConnection.Dispose()
+
             ' Only these two messages send the user to the data integrity page. Redirect with True
             ' ends the response there.
             If ex.Message = "RedirectException" Or ex.Message = "Padding is invalid and cannot be removed." Then

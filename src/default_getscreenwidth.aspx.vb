@@ -60,7 +60,6 @@ Partial Class passwords_shared_default_getscreenwidth
         Dim myConnection As OleDbConnection = Nothing
         Dim myCommand As OleDbCommand = Nothing
         Dim myReader As OleDbDataReader = Nothing
-        Dim ErrorLogID As Object = Nothing
 
         Try
             myConnection = New OleDbConnection("Provider=SQLNCLI11;" & ConfigurationManager.ConnectionStrings("PasswordstateConnectionString").ConnectionString)
